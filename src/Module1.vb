@@ -48,7 +48,7 @@ Module Module1
 
 
             ' Check instrument errors by calling ErrorQuery
-            Call ReadInstruemtError(dmm)
+            Call ReadInstrumentError(dmm)
 
 
         Catch exception As Exception
@@ -76,7 +76,7 @@ Module Module1
     ''' <summary>
     ''' Takes the general IVI driver interface, so only its Utility members are used here.
     ''' </summary>
-    Sub ReadInstruemtError(ByVal agDrvr As Ivi.Driver.Interop.IIviDriver)
+    Sub ReadInstrumentError(ByVal agDrvr As Ivi.Driver.Interop.IIviDriver)
 
         ' Starts at 999 so the loop runs at least once. The loop stops only when ErrorQuery sets
         ' the code to 0, and each pass prints one entry, including the final zero.

@@ -9,13 +9,13 @@ Public Class Module1Tests
     End Sub
 
     <Fact>
-    Public Sub ReadInstruemtErrorPrintsTheQueueDownToZero()
+    Public Sub ReadInstrumentErrorPrintsTheQueueDownToZero()
         Dim dmm As New Agilent.Agilent34401.Interop.Agilent34401
         dmm.Initialize("GPIB0::2::INSTR", True, True, "Simulate=true")
         dmm.Trigger.MultiPoint.Count = 0
         Dim out As New IO.StringWriter
         Console.SetOut(out)
-        Example1.Module1.ReadInstruemtError(dmm)
+        Example1.Module1.ReadInstrumentError(dmm)
         Assert.Equal(vbLf & "ErrorQuery: -222, Data out of range" & vbLf & "ErrorQuery: 0, No error" & vbLf, out.ToString())
     End Sub
 End Class
